@@ -142,14 +142,15 @@ Module RprtGen
 
             ' Reading starts after text(0). Each pass types the line read on the previous pass, so
             ' the first pass types an empty paragraph. The line containing the transLines(4)
-            ' marker is read but never typed. On exit lnIndex points at the line after the marker,
-            ' which is handed to HandleImg.
+            ' marker is read but never typed; without the marker, the last line is typed after the
+            ' loop. On exit lnIndex points at the line after the marker, which is handed to HandleImg.
             lnIndex = 1
             While (lnIndex < lnCnt And Not tempImg.Contains(transLines(4)))
                 TypeStyledText(0, tempImg)
                 tempImg = text(lnIndex)
                 lnIndex += 1
             End While
+            If Not tempImg.Contains(transLines(4)) Then TypeStyledText(0, tempImg)
 
             TypeStyledText(1, transLines(5))
             wrdSel.ParagraphFormat.Alignment = 1
@@ -340,7 +341,7 @@ Module RprtGen
             ' then with transLines(12) as a picture. If neither file exists, nothing is inserted
             ' and no blank line follows.
             fileName = text.Substring(fileOpen, fileClose - fileOpen) & transLines(11)
-            flPath = rootDir & "\images\" & fileName
+            flPath = rootDir & Path.DirectorySeparatorChar & "images" & Path.DirectorySeparatorChar & fileName
             fileExists = File.Exists(flPath)
 
             If (fileExists) Then
@@ -349,7 +350,7 @@ Module RprtGen
 
             Else
                 fileName = text.Substring(fileOpen, fileClose - fileOpen) & transLines(12)
-                flPath = rootDir & "\images\" & fileName
+                flPath = rootDir & Path.DirectorySeparatorChar & "images" & Path.DirectorySeparatorChar & fileName
                 fileExists = File.Exists(flPath)
 
                 If (fileExists) Then
@@ -553,7 +554,7 @@ Module RprtGen
                             cellFnt.Bold = True
                             cellText = cellText.Replace("**", " ")
                         Else
-                            cellFnt.Bold = False
+                            cellFnt.Bold = rowOneBoldFlg And row = 0
                         End If
                         cellFnt.Italic = False
                         cell.Range.InsertAfter(cellText)
@@ -730,8 +731,8 @@ Module RprtGen
         show = cmdStr.Substring(showLoc)
 
         'To bring to Lower Argument path
-        iArgLn = contFile.LastIndexOf("\")
-        ' rootDir keeps its trailing backslash, so link and image paths are appended directly.
+        iArgLn = contFile.LastIndexOf(Path.DirectorySeparatorChar)
+        ' rootDir keeps its trailing separator, so link and image paths are appended directly.
         area = Left(contFile, iArgLn + 1)
 
         'Set some variables
