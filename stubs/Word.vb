@@ -36,6 +36,7 @@ Namespace Word
     End Class
 
     Public Class Document
+        Friend Const PageBreak As String = "--- page break ---"
         Friend ReadOnly App As Application
         Friend ReadOnly Items As New List(Of Object)
         Friend Current As Paragraph
@@ -75,8 +76,9 @@ Namespace Word
             For Each item In Written()
                 text.Append(item.ToString()).Append(vbLf)
             Next
-            File.WriteAllText(FileName, text.ToString(), New UTF8Encoding(False))
-            If App.Visible Then Console.Write(text.ToString())
+            Dim saved As String = text.ToString()
+            File.WriteAllText(FileName, saved, New UTF8Encoding(False))
+            If App.Visible Then Console.Write(saved)
         End Sub
     End Class
 
@@ -89,16 +91,20 @@ Namespace Word
                 Return List(index - 1)
             End Get
         End Property
+
+        ' A new table or table of contents goes after what is there.
+        Protected Function Place(made As T, Range As Selection) As T
+            List.Add(made)
+            Range.Doc.Append(made)
+            Return made
+        End Function
     End Class
 
     Public Class Tables
         Inherits Collection(Of Table)
 
         Public Function Add(Range As Selection, NumRows As Integer, NumColumns As Integer) As Table
-            Dim made As New Table(NumRows, NumColumns)
-            List.Add(made)
-            Range.Doc.Append(made)
-            Return made
+            Return Place(New Table(NumRows, NumColumns), Range)
         End Function
     End Class
 
@@ -111,10 +117,7 @@ Namespace Word
                             Optional RightAlignPageNumbers As Object = Nothing, Optional IncludePageNumbers As Object = Nothing,
                             Optional AddedStyles As Object = Nothing, Optional UseHyperlinks As Object = Nothing,
                             Optional HidePageNumbersInWeb As Object = Nothing, Optional UseOutlineLevels As Object = Nothing) As TableOfContents
-            Dim made As New TableOfContents(Range.Doc)
-            List.Add(made)
-            Range.Doc.Append(made)
-            Return made
+            Return Place(New TableOfContents(Range.Doc), Range)
         End Function
     End Class
 
@@ -186,7 +189,7 @@ Namespace Word
         End Sub
 
         Public Sub InsertBreak()
-            Doc.Append("--- page break ---")
+            Doc.Append(Document.PageBreak)
         End Sub
 
         Public Sub [GoTo](What As Object, Which As Object)
@@ -201,9 +204,10 @@ Namespace Word
                 If head(1) <> AscW("P"c) Or head(2) <> AscW("N"c) Or head(3) <> AscW("G"c) Then
                     Throw New NotSupportedException("The picture format of " & FileName & " is not supported: " & Path.GetExtension(FileName))
                 End If
-                ' The PNG header holds the width and height in pixels, 96 to the inch.
-                shape.Width = ((CInt(head(16)) << 24) Or (CInt(head(17)) << 16) Or (CInt(head(18)) << 8) Or head(19)) * 0.75
-                shape.Height = ((CInt(head(20)) << 24) Or (CInt(head(21)) << 16) Or (CInt(head(22)) << 8) Or head(23)) * 0.75
+                ' The PNG header holds the width and height in pixels, big-endian, 96 to the inch.
+                Dim points = Function(at As Integer) ((CInt(head(at)) << 24) Or (CInt(head(at + 1)) << 16) Or (CInt(head(at + 2)) << 8) Or head(at + 3)) * 0.75
+                shape.Width = points(16)
+                shape.Height = points(20)
             End Using
             Doc.Current.Items.Add(shape)
             Return shape
@@ -419,7 +423,7 @@ Namespace Word
             Dim page As Integer = 1
             entries.Clear()
             For Each item In doc.Written()
-                If item.Equals("--- page break ---") Then page += 1
+                If item.Equals(Document.PageBreak) Then page += 1
                 Dim p As Paragraph = TryCast(item, Paragraph)
                 If p IsNot Nothing AndAlso p.Style < -1 Then
                     entries.Add("TOC: " & New String(" "c, 2 * (-2 - p.Style)) & p.Text & " ... " & page)
