@@ -44,24 +44,30 @@ Module RprtGen
         ' The paths from ParseCmdLine are needed here. Translations must load before any Write
         ' call, since all of them read transLines.
         Initialize()
-        InitializeTranslation()
+        Try
+            InitializeTranslation()
 
-        ' Each call consumes one section up to the next separator, so the calls follow the section
-        ' order of the source, with links last.
-        tempFileLines = ReadLines(fileLines)
-        tempTOCLines = ReadLines(tableOfContentsLines)
-        tempObjLines = ReadLines(objectiveOverviewLines)
-        tempContLines = ReadLines(contentLines)
-        linkPgCount = GetLinkRefs(linkPgLines)
+            ' Each call consumes one section up to the next separator, so the calls follow the
+            ' section order of the source, with links last.
+            tempFileLines = ReadLines(fileLines)
+            tempTOCLines = ReadLines(tableOfContentsLines)
+            tempObjLines = ReadLines(objectiveOverviewLines)
+            tempContLines = ReadLines(contentLines)
+            linkPgCount = GetLinkRefs(linkPgLines)
 
-        fileRdr.Close()
+            fileRdr.Close()
 
-        WriteTitle(fileLines, tempFileLines)
-        WriteTOC(tableOfContentsLines, tempTOCLines)
-        WriteOverview(objectiveOverviewLines, tempObjLines)
-        WriteContent(contentLines, tempContLines)
+            WriteTitle(fileLines, tempFileLines)
+            WriteTOC(tableOfContentsLines, tempTOCLines)
+            WriteOverview(objectiveOverviewLines, tempObjLines)
+            WriteContent(contentLines, tempContLines)
 
-        Finalize()
+            Finalize()
+        Catch When showApp = False
+            ' A hidden Word would keep running after the error, so it is closed first.
+            wrdApp.Quit()
+            Throw
+        End Try
 
     End Sub
 
@@ -676,8 +682,8 @@ Module RprtGen
             'cut off link label
             fileLine = linkLines(i - 1)
             ' This keeps the text between the first ":" and the first double quote, trimmed: '1:
-            ' img\logo.png "Logo"' gives "img\logo.png". A line with no quote after its colon is
-            ' skipped.
+            ' img\logo.png "Logo"' gives "img\logo.png". A line with no quote after its colon
+            ' keeps its place with an empty path, so later links keep their numbers.
             pos1 = fileLine.IndexOf(":") + 1
             pos2 = fileLine.IndexOf(ChrW(34))
 
@@ -686,6 +692,8 @@ Module RprtGen
                 fileLine = fileLine.Trim(" ")
                 fileLine = fileLine.Trim(vbTab)
                 linkLines1.Insert(i - 1, fileLine)
+            Else
+                linkLines1.Insert(i - 1, "")
             End If
         Next
 
@@ -783,6 +791,7 @@ Module RprtGen
                 transLines.Insert(i, fileLine)
                 i += 1
             End While
+            translate.Close()
 
         Catch ex As UnauthorizedAccessException
         End Try

@@ -10,12 +10,11 @@ Public Class RprtGenTests
     ' Lines are separated by "|"; link 1 is a 64 by 32 pixel logo, link 2 a 100 by 1000 pixel map.
     Function Report(Optional content As String = "# Intro|Some text.", Optional title As String = "# Report|Sub one|Sub two|## Part|Client|Date",
                     Optional overview As String = "## Goal|Aim one.|MARK here|![Map][2]", Optional poor As String = Trans,
-                    Optional show As String = "false") As String()
+                    Optional show As String = "false", Optional links As String = "1: img\logo.png ""Logo""|2: img\map.png ""Map""") As String()
         Const Sep As String = "|- - - - - - - - - - - - - - - - - - - |"
         Png("img/logo.png", 64, 32)
         Png("img/map.png", 100, 1000)
-        File.WriteAllText(dir & "/c.txt", (title & Sep & "Contents" & Sep & overview & Sep & content & Sep &
-                                            "1: img\logo.png ""Logo""|2: img\map.png ""Map""").Replace("|", vbLf))
+        File.WriteAllText(dir & "/c.txt", (title & Sep & "Contents" & Sep & overview & Sep & content & Sep & links).Replace("|", vbLf))
         File.WriteAllText(dir & "/t.txt", poor.Replace("|", vbLf))
         Dim start As New ProcessStartInfo("mono", AppContext.BaseDirectory & "../../../../src/bin/Debug/net48/App.exe from=" & dir &
                                           "/c.txt to=" & dir & "/r.docx poor=" & dir & "/t.txt show=" & show) With {.RedirectStandardOutput = True}
@@ -83,6 +82,9 @@ Public Class RprtGenTests
     <Fact> Sub OverviewTextAndCappedPicture()
         Follows(Report(), "Heading 1: Overview", "Normal: ", "Normal: Aim one.", "Heading 1: Picture",
                 "Normal (centred): [picture " & dir & "/img\map.png 58x576pt]", "--- page break ---")
+        ' A link line without a quote keeps its number, so link 3 is still the third line.
+        Follows(Report(overview:="## Goal|Aim one.|MARK here|![Map][3]", links:="1: img\logo.png ""Logo""|2: img\logo.png|3: img\map.png ""Map"""),
+                "Heading 1: Picture", "Normal (centred): [picture " & dir & "/img\map.png 58x576pt]")
     End Sub
 
     <Fact> Sub OverviewWithoutMarkerKeepsItsLastLine()
