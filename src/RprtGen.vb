@@ -25,8 +25,6 @@ Module RprtGen
     'then call the report builder functions to write the document.
     <STAThread()>
     Public Sub Main()
-        Dim fileLine As String
-        Dim lineCount As Integer
         Dim tempFileLines As Integer : tempFileLines = 0
         Dim fileLines As New ArrayList
         Dim tempTOCLines As Integer : tempTOCLines = 0
@@ -35,8 +33,6 @@ Module RprtGen
         Dim objectiveOverviewLines As New ArrayList
         Dim tempContLines As Integer : tempContLines = 0
         Dim contentLines As New ArrayList
-        Dim lineIndex As Integer : lineIndex = 0
-        Dim endLine As Integer : endLine = 0
 
         ParseCmdLine()
 
@@ -714,7 +710,6 @@ Module RprtGen
         Dim oApplCnt As Integer
         Dim poLnCt As Integer
         Dim area As String
-        Dim flLpos As Integer
 
         Dim contFile As String
         Dim savFile As String
