@@ -9,7 +9,7 @@ Module RprtGen
     Dim rootDir As String
     Dim contentFile As String
     Dim saveToFile As String
-    Dim poorFile As String
+    Dim translationFile As String
     Dim wrdApp As Object
     Dim wrdDoc As Object
     Dim wrdSel As Object
@@ -19,7 +19,7 @@ Module RprtGen
     Dim linkPgCount As Integer
     Dim linkPgLines As New ArrayList
     Dim transLines As New ArrayList
-    Dim linkLines1 As New ArrayList
+    Dim linkPaths As New ArrayList
 
     'Main function: parse command line arguments, read the content .txt file into memory,
     'then call the report builder functions to write the document.
@@ -71,21 +71,21 @@ Module RprtGen
     'then the part title, then the client and company name, then date.
     Public Sub WriteTitle(ByRef text As ArrayList, ByRef lnCnt As Integer)
 
-        Dim skipObjective As Integer : skipObjective = 0
+        Dim logoIndex As Integer : logoIndex = 0
         Const cocWebSite As String = "www.company.example"
 
         Try
             wrdSel.ParagraphFormat.Alignment = 1
 
-            ' A title line containing "!" is an image reference. skipObjective then picks the
+            ' A title line containing "!" is an image reference. logoIndex then picks the
             ' logo's link entry: entry 1 when the title is an image, entry 0 otherwise. The
             ' section needs at least six lines; fewer throw into the Catch.
             If text(0).Contains("!") Then
                 HandleImg(text(0))
-                skipObjective = 1
+                logoIndex = 1
             Else
                 TypeFormattedText(True, False, 24, text(0).Trim("#") & vbNewLine)
-                skipObjective = 0
+                logoIndex = 0
             End If
 
             TypeFormattedText(False, True, 12, text(1) & vbNewLine)
@@ -93,7 +93,7 @@ Module RprtGen
             TypeFormattedText(True, False, 24, text(3).Trim("#") & vbNewLine)
             TypeFormattedText(False, True, 12, text(4) & " " & text(5) & vbNewLine & vbNewLine & vbNewLine & vbNewLine)
 
-            wrdSel.InlineShapes.AddPicture(rootDir & linkLines1(skipObjective), False, True)
+            wrdSel.InlineShapes.AddPicture(rootDir & linkPaths(logoIndex), False, True)
             wrdSel.TypeParagraph()
 
             TypeFormattedText(False, False, 12, cocWebSite)
@@ -134,7 +134,7 @@ Module RprtGen
     Public Sub WriteOverview(ByRef text As ArrayList, ByRef lnCnt As Integer)
 
         Dim lnIndex As Integer
-        Dim tempImg As String : tempImg = ""
+        Dim prevLine As String : prevLine = ""
 
         Try
 
@@ -147,12 +147,12 @@ Module RprtGen
             ' marker is read but never typed; without the marker, the last line is typed after the
             ' loop. On exit lnIndex points at the line after the marker, which is handed to HandleImg.
             lnIndex = 1
-            While (lnIndex < lnCnt And Not tempImg.Contains(transLines(4)))
-                TypeStyledText(0, tempImg)
-                tempImg = text(lnIndex)
+            While (lnIndex < lnCnt And Not prevLine.Contains(transLines(4)))
+                TypeStyledText(0, prevLine)
+                prevLine = text(lnIndex)
                 lnIndex += 1
             End While
-            If Not tempImg.Contains(transLines(4)) Then TypeStyledText(0, tempImg)
+            If Not prevLine.Contains(transLines(4)) Then TypeStyledText(0, prevLine)
 
             TypeStyledText(1, transLines(5))
             wrdSel.ParagraphFormat.Alignment = 1
@@ -399,14 +399,14 @@ Module RprtGen
         'bold, italic, increment
         If i_Bold >= 0 Or i_Italic >= 0 Then
             If i_Bold >= 0 And i_Italic >= 0 Then
-                Dim first As Integer : first = Math.Max(i_Bold, i_Italic)
-                Dim second As Integer : second = Math.Min(i_Bold, i_Italic)
-                i_First = second
+                Dim later As Integer : later = Math.Max(i_Bold, i_Italic)
+                Dim earlier As Integer : earlier = Math.Min(i_Bold, i_Italic)
+                i_First = earlier
                 ' When "**" sits directly before "_", or "_" directly before "**", the pair counts
                 ' as one bold-italic marker. The closing marker searched for is its mirror image,
                 ' so "**_x_**" closes on "_**".
-                If second = i_Bold Then
-                    If first - second = 2 Then
+                If earlier = i_Bold Then
+                    If later - earlier = 2 Then
                         wrdLen = 3
                         bold = True
                         italic = True
@@ -417,7 +417,7 @@ Module RprtGen
                         italic = False
                         emphTerm = "**"
                     End If
-                ElseIf first - second = 1 Then
+                ElseIf later - earlier = 1 Then
                     wrdLen = 3
                     bold = True
                     italic = True
@@ -493,14 +493,14 @@ Module RprtGen
         Dim obj As Object
 
         ' The number comes from the second bracket pair and is 1-based, so "![Chart][2]" uses
-        ' linkLines1(1). A non-numeric value throws into the calling section's Try.
+        ' linkPaths(1). A non-numeric value throws into the calling section's Try.
         beg = line.IndexOf("]") + 1
         Dim numOpen As Integer = line.IndexOf("[", beg) + 1
         close = line.IndexOf("]", beg)
         imgNum = line.Substring(numOpen, close - numOpen)
         fileNumber = Integer.Parse(imgNum) - 1
 
-        obj = wrdSel.InlineShapes.AddPicture(rootDir & linkLines1(fileNumber), False, True)
+        obj = wrdSel.InlineShapes.AddPicture(rootDir & linkPaths(fileNumber), False, True)
 
         ' Only the height is capped here; the width is not touched.
         If obj.Height > wrdApp.InchesToPoints(8) Then
@@ -671,7 +671,7 @@ Module RprtGen
 
         Dim lineCnt As Integer : lineCnt = ReadLines(linkLines)
 
-        linkLines1 = New ArrayList
+        linkPaths = New ArrayList
 
         For i = 1 To lineCnt
 
@@ -687,14 +687,14 @@ Module RprtGen
                 fileLine = fileLine.Substring(pos1, pos2 - pos1)
                 fileLine = fileLine.Trim(" ")
                 fileLine = fileLine.Trim(vbTab)
-                linkLines1.Insert(i - 1, fileLine)
+                linkPaths.Insert(i - 1, fileLine)
             Else
-                linkLines1.Insert(i - 1, "")
+                linkPaths.Insert(i - 1, "")
             End If
         Next
 
         'Return the upper bound of the link list
-        Return linkLines1.Count - 1
+        Return linkPaths.Count - 1
 
     End Function
 
@@ -706,31 +706,31 @@ Module RprtGen
         Dim poorLoc As Integer : poorLoc = cmdStr.IndexOf("poor=") + 5
         Dim showLoc As Integer : showLoc = cmdStr.IndexOf("show=") + 5
         Dim iArgLn As Integer
-        Dim rdrCnt As Integer
-        Dim oApplCnt As Integer
-        Dim poLnCt As Integer
+        Dim fromEnd As Integer
+        Dim toEnd As Integer
+        Dim poorEnd As Integer
         Dim area As String
 
         Dim contFile As String
         Dim savFile As String
-        Dim poFile As String
+        Dim transFile As String
         Dim show As String
 
         ' The from= value ends at the first ".txt" and poor= at the last, so the content file must
         ' be the first .txt in the command and the language file the last. The to= value ends at
         ' the last ".docx", or at ".doc" when "docx" never appears. show= takes the rest, so it
         ' must come last; only exactly "true" shows Word.
-        rdrCnt = cmdStr.IndexOf(".txt") + 4
+        fromEnd = cmdStr.IndexOf(".txt") + 4
         If cmdStr.Contains("docx") Then
-            oApplCnt = cmdStr.LastIndexOf(".docx") + 5
+            toEnd = cmdStr.LastIndexOf(".docx") + 5
         Else
-            oApplCnt = cmdStr.LastIndexOf(".doc") + 4
+            toEnd = cmdStr.LastIndexOf(".doc") + 4
         End If
-        poLnCt = cmdStr.LastIndexOf(".txt") + 4
+        poorEnd = cmdStr.LastIndexOf(".txt") + 4
 
-        contFile = cmdStr.Substring(fromLoc, cmdStr.Length - fromLoc - (cmdStr.Length - rdrCnt))
-        savFile = cmdStr.Substring(toLoc, cmdStr.Length - toLoc - (cmdStr.Length - oApplCnt))
-        poFile = cmdStr.Substring(poorLoc, cmdStr.Length - poorLoc - (cmdStr.Length - poLnCt))
+        contFile = cmdStr.Substring(fromLoc, cmdStr.Length - fromLoc - (cmdStr.Length - fromEnd))
+        savFile = cmdStr.Substring(toLoc, cmdStr.Length - toLoc - (cmdStr.Length - toEnd))
+        transFile = cmdStr.Substring(poorLoc, cmdStr.Length - poorLoc - (cmdStr.Length - poorEnd))
         show = cmdStr.Substring(showLoc)
 
         'To bring to Lower Argument path
@@ -742,7 +742,7 @@ Module RprtGen
         rootDir = area
         contentFile = contFile
         saveToFile = savFile
-        poorFile = poFile
+        translationFile = transFile
         showApp = show.Equals("true")
 
     End Sub
@@ -773,7 +773,7 @@ Module RprtGen
         Try
 
             Dim i As Integer
-            Dim translate As New StreamReader(poorFile, System.Text.Encoding.UTF8)
+            Dim translate As New StreamReader(translationFile, System.Text.Encoding.UTF8)
 
             i = 0
 
