@@ -681,7 +681,7 @@ Module RprtGen
             ' img\logo.png "Logo"' gives "img\logo.png". A line with no quote after its colon
             ' keeps its place with an empty path, so later links keep their numbers.
             pos1 = fileLine.IndexOf(":") + 1
-            pos2 = fileLine.IndexOf(ChrW(34))
+            pos2 = fileLine.IndexOf(ControlChars.Quote)
 
             If pos2 > pos1 Then
                 fileLine = fileLine.Substring(pos1, pos2 - pos1)
